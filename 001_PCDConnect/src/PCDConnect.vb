@@ -141,7 +141,7 @@ Public Class PCDConnect
 
 
     ''' <summary>
-    ''' Get the Windows login account associated to the a generic process
+    ''' Get the Windows login account associated to the named process (its name without ".exe")
     ''' The credentials (login account and password) must be provided
     ''' </summary>
     ''' <returns></returns>
@@ -154,6 +154,8 @@ Public Class PCDConnect
             Dim ProcessName As ManagementObjectCollection = oProcessName.Get()
 
             For Each pname As ManagementObject In ProcessName
+                ' Only the named process counts. WMI's Name is its executable's file name.
+                If Not String.Equals(CStr(pname("Name")), sProcess & ".exe", StringComparison.OrdinalIgnoreCase) Then Continue For
                 ' the process owner is returned as the first & second arguments (User & Domain) of the InvokeMethod()
                 Dim ownerInfo(2) As Object
                 ' GetOwner writes the user into slot 0 and the domain into slot 1. Processes whose

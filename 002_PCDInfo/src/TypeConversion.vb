@@ -7,6 +7,7 @@ Public Class TypeConversion
    '----------------------------------------------------------------------------
    Public Default Overridable ReadOnly Property StringToByteArray(ByVal sToConvert As String) As Byte()
       Get
+         _ByteArray = System.Text.Encoding.Default.GetBytes(sToConvert)
          Return _ByteArray
       End Get
    End Property

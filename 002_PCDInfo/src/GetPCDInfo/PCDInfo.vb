@@ -300,7 +300,7 @@ Public Class PCDInfo
             If SHGetSpecialFolderPath(0, sPath, CSIDL, 0) = 0 Then
                 sLocPath = ""
             Else
-                sLocPath = Left$(sPath, InStr(sPath, Chr$(0)) - 1)
+                sLocPath = Left$(sPath, InStr(sPath, Chr(0)) - 1)
             End If
             Trace.WriteLine("GetSpecialFolderLocation - CSIDL: " & CSIDL & " sPath=" & sPath)
         Catch LocExeption As Exception
@@ -456,9 +456,25 @@ CharSet:=System.Runtime.InteropServices.CharSet.Ansi, SetLastError:=True)> _
         End Try
     End Function
 
+    ''' <summary>
+    ''' The folder an alignment of the part program is recalled from first: the part program's own
+    ''' folder when recall searches there and either searches it first or does not search the user
+    ''' directory, else the default folder of probes, alignments and part programs when recall
+    ''' searches the user directory, else an empty string.
+    ''' </summary>
     Public Function GetTheAlignmentFolderName(ByVal PP As PCDLRN.PartProgram) As String
         Dim sLocFolder As String = String.Empty
-
+        Try
+            With Me.PCDSearchOptions
+                If .RecallAlignment_SearchesInCurrentDirectory And (.RecallAlignment_SearchesInCurrentDirectoryFirst Or Not .RecallAlignment_SearchesInUserDirectory) Then
+                    sLocFolder = PP.Path
+                ElseIf .RecallAlignment_SearchesInUserDirectory Then
+                    sLocFolder = Me.PCDDocumentFilesFolder
+                End If
+            End With
+        Catch LocExeption As Exception
+            Me.GenericExeptionMessage(LocExeption, "GetTheAlignmentFolderName")
+        End Try
         Return sLocFolder
     End Function
 
@@ -480,7 +496,7 @@ CharSet:=System.Runtime.InteropServices.CharSet.Ansi, SetLastError:=True)> _
                 Dim sKey As String = sArray(I)
                 ' The trailing space is part of the required prefix, so "PC-DMIS " must be
                 ' followed by more text.
-                If sKey.StartsWith("PC-DMIS ") Then
+                If sKey.StartsWith("PC-DMIS ", StringComparison.OrdinalIgnoreCase) Then
                     Dim SLocRegistryKey As Microsoft.Win32.RegistryKey = My.Computer.Registry.LocalMachine.OpenSubKey(sFolder & "\" & sKey)
                     For Each Str As String In SLocRegistryKey.GetValueNames
                         If Str = "DisplayIcon" Then
@@ -540,7 +556,7 @@ CharSet:=System.Runtime.InteropServices.CharSet.Ansi, SetLastError:=True)> _
                     PGB.Parent.Refresh()
                 End If
                 Dim sKey As String = sArray(I)
-                If sKey.StartsWith("PC-DMIS ") Then
+                If sKey.StartsWith("PC-DMIS ", StringComparison.OrdinalIgnoreCase) Then
                     Dim SLocRegistryKey As Microsoft.Win32.RegistryKey = My.Computer.Registry.LocalMachine.OpenSubKey(sFolder & "\" & sKey)
                     For Each Str As String In SLocRegistryKey.GetValueNames
                         If Str = "DisplayIcon" Then
@@ -636,7 +652,7 @@ CharSet:=System.Runtime.InteropServices.CharSet.Ansi, SetLastError:=True)> _
     Public Function GetTheFolderNameWithTheCustomizeFiles(ByVal sExecutable As String) As String
         Dim sReturn As String = Nothing
         Try
-            sReturn = GetTheFolderName(Me.Folder_LOCAL_APPDATA, Me.PCDExecutable, EnumFolder.CUSTOMIZEFOLDER)
+            sReturn = GetTheFolderName(Me.Folder_LOCAL_APPDATA, sExecutable, EnumFolder.CUSTOMIZEFOLDER)
         Catch LocExeption As Exception
             GenericExeptionMessage(LocExeption, "GetTheFolderNameWithTheCustomizeFiles")
         End Try
@@ -646,7 +662,7 @@ CharSet:=System.Runtime.InteropServices.CharSet.Ansi, SetLastError:=True)> _
     Public Function GetTheFileVersion(ByVal sExecutable As String) As String
         Dim sReturn As String = Nothing
         Try
-            sReturn = GetTheFolderName(Me.Folder_LOCAL_APPDATA, Me.PCDExecutable, EnumFolder.CUSTOMIZEFOLDER)
+            sReturn = FileVersionInfo.GetVersionInfo(sExecutable).FileVersion
         Catch LocExeption As Exception
             Me.GenericExeptionMessage(LocExeption, "GetTheFileVersion")
         End Try

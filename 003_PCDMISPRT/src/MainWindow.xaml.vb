@@ -1,0 +1,3 @@
+Class MainWindow
+
+End Class
