@@ -6,6 +6,7 @@ Imports System.Windows.Forms
 ''' text (Mono's WinForms holds a box's text in its internal property UIAMessage).
 ''' </summary>
 Public Class MessageBoxCloser
+    Implements IDisposable
     Private WithEvents LocTimer As New Timer With {.Interval = 100, .Enabled = True}
     Public ReadOnly Shown As New List(Of String)
 
@@ -17,5 +18,9 @@ Public Class MessageBoxCloser
             Console.WriteLine("Message box " & sShown)
             LocForm.Close()
         Next
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        LocTimer.Dispose()
     End Sub
 End Class
