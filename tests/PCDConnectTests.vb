@@ -11,15 +11,15 @@ Public Class PCDConnectTests
     ' Message boxes shown by the test on this thread are closed and kept here.
     Private ReadOnly LocBoxes As New MessageBoxCloser
 
-    Public Sub Dispose() Implements IDisposable.Dispose
-        LocBoxes.Dispose()
-    End Sub
-
     Public Sub New(ByVal LocHost As Host)
         Me.LocHost = LocHost
         LocHost.StopAll()
         Dim LocApp As New PCDLRN.Application
         LocApp.ActivePartProgram = Nothing
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        LocBoxes.Dispose()
     End Sub
 
     <Fact>

@@ -4,7 +4,6 @@ Imports System.Reflection.Emit
 Imports System.Windows.Forms
 Imports Microsoft.Win32
 Imports PCDInfo
-Imports PCDInfo.GetPCDInfo
 Imports Xunit
 
 <Collection("Host")>
@@ -14,12 +13,12 @@ Public Class PCDInfoTests
     ' Message boxes shown by the test on this thread are closed and kept here.
     Private ReadOnly LocBoxes As New MessageBoxCloser
 
-    Public Sub Dispose() Implements IDisposable.Dispose
-        LocBoxes.Dispose()
-    End Sub
-
     Public Sub New(ByVal LocHost As Host)
         Me.LocHost = LocHost
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        LocBoxes.Dispose()
     End Sub
 
     ''' <summary>
@@ -82,6 +81,7 @@ Public Class PCDInfoTests
         Else
             Assert.Equal(Environment.GetEnvironmentVariable("LOCALAPPDATA") & "\WAI\PC-DMIS\" & sFolderVersion, LocInfo.PCDUserFilesFolder)
         End If
+        Assert.Empty(LocBoxes.Shown)
     End Sub
 
     <Fact>
@@ -89,6 +89,7 @@ Public Class PCDInfoTests
         Dim sOther As String = MakeExecutable("2010.7.0.0")
         Dim sNode As String = If(IntPtr.Size = 8, "Wow6432Node\", "")
         Dim sUninstall As String = "HKEY_LOCAL_MACHINE\SOFTWARE\" & sNode & "Microsoft\Windows\CurrentVersion\Uninstall\"
+        Registry.SetValue(sUninstall & "PC-DMIS 2010 MR2", "DisplayName", "PC-DMIS 2010 MR2")
         Registry.SetValue(sUninstall & "PC-DMIS 2010 MR2", "DisplayIcon", """" & sOther & """")
         Registry.SetValue(sUninstall & "PC-DMIS 2009", "DisplayIcon", Path.Combine(LocHost.Folder, "missing", "pcdlrn.exe"))
         Registry.SetValue(sUninstall & "Other 1.0", "DisplayIcon", Path.Combine(LocHost.Folder, "pcdlrn.exe"))
@@ -132,6 +133,7 @@ Public Class PCDInfoTests
         Dim LocPP As New PCDLRN.PartProgram With {.Path = LocHost.Folder}
         Dim LocFolders As New Dictionary(Of String, String) From {{"part program", LocPP.Path}, {"documents", LocInfo.PCDDocumentFilesFolder}, {"", ""}}
         Assert.Equal(LocFolders(sExpected), LocInfo.GetTheAlignmentFolderName(LocPP))
+        Assert.Empty(LocBoxes.Shown)
     End Sub
 
     <Fact>
