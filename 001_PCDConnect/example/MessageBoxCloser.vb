@@ -13,6 +13,7 @@ Public Class MessageBoxCloser
     Private Sub LocTimer_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles LocTimer.Tick
         For Each LocForm As Form In Application.OpenForms.Cast(Of Form).ToList()
             Dim LocText As PropertyInfo = LocForm.GetType().GetProperty("UIAMessage", BindingFlags.NonPublic Or BindingFlags.Instance)
+            If LocText Is Nothing Then Continue For
             Dim sShown As String = LocForm.Text & ": " & CStr(LocText.GetValue(LocForm))
             Shown.Add(sShown)
             Console.WriteLine("Message box " & sShown)
