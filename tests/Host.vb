@@ -43,6 +43,24 @@ Public Class Host
     End Sub
 End Class
 
+''' <summary>
+''' Base of the test classes: the host, and the message boxes that a test shows on its thread,
+''' closed and kept.
+''' </summary>
+Public MustInherit Class HostTests
+    Implements IDisposable
+    Protected ReadOnly LocHost As Host
+    Protected ReadOnly LocBoxes As New MessageBoxCloser
+
+    Protected Sub New(ByVal LocHost As Host)
+        Me.LocHost = LocHost
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        LocBoxes.Dispose()
+    End Sub
+End Class
+
 <CollectionDefinition("Host")>
 Public Class HostCollection
     Implements ICollectionFixture(Of Host)

@@ -6,20 +6,13 @@ Imports Xunit
 
 <Collection("Host")>
 Public Class PCDConnectTests
-    Implements IDisposable
-    Private ReadOnly LocHost As Host
-    ' Message boxes shown by the test on this thread are closed and kept here.
-    Private ReadOnly LocBoxes As New MessageBoxCloser
+    Inherits HostTests
 
     Public Sub New(ByVal LocHost As Host)
-        Me.LocHost = LocHost
+        MyBase.New(LocHost)
         LocHost.StopAll()
         Dim LocApp As New PCDLRN.Application
         LocApp.ActivePartProgram = Nothing
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        LocBoxes.Dispose()
     End Sub
 
     <Fact>

@@ -8,17 +8,10 @@ Imports Xunit
 
 <Collection("Host")>
 Public Class PCDInfoTests
-    Implements IDisposable
-    Private ReadOnly LocHost As Host
-    ' Message boxes shown by the test on this thread are closed and kept here.
-    Private ReadOnly LocBoxes As New MessageBoxCloser
+    Inherits HostTests
 
     Public Sub New(ByVal LocHost As Host)
-        Me.LocHost = LocHost
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        LocBoxes.Dispose()
+        MyBase.New(LocHost)
     End Sub
 
     ''' <summary>
