@@ -72,6 +72,7 @@ Public Class PCDConnectTests
         Assert.StartsWith("Fehler bei Verbinden.", LocStrings.Read_ResX("de", "msgPCDMISCannotConnect"))
         Assert.StartsWith("Cannot connect.", LocStrings.Read_ResX("gb", "msgPCDMISCannotConnect"))
         Assert.StartsWith("Cannot connect.", LocStrings.Read_ResX("fr", "msgPCDMISCannotConnect"))
+        Assert.StartsWith("Different users.", LocStrings.Read_ResX("en", "msgOwnerMismatch"))
         Assert.Equal("", LocStrings.Read_ResX("de", "msgNoSuchKey"))
     End Sub
 

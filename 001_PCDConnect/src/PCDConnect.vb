@@ -70,6 +70,7 @@ Public Class PCDConnect
                     Dim pHandle As IntPtr = pcdProcess.Handle
                     System.Diagnostics.Trace.WriteLine("PCDProcess.Handle:" & pcdProcess.Handle.ToString)
                     System.Diagnostics.Trace.Flush()
+                    pcdProcess.Dispose()
 
                     tmp = True
                 Catch ex As Exception
@@ -98,8 +99,9 @@ Public Class PCDConnect
 
             tmp = False
             If IsPCDProcessAccessibleFromAutomation() Then
-                ' ActivePartProgram is Nothing when no part program is open, which gives False.
-                Dim actPP As PCDLRN.PartProgram = GetPCDApplication().ActivePartProgram
+                ' ActivePartProgram is Nothing when no part program is open, and so is actPP when
+                ' GetPCDApplication cannot connect; both give False.
+                Dim actPP As PCDLRN.PartProgram = GetPCDApplication()?.ActivePartProgram
                 If actPP IsNot Nothing Then
                     tmp = True
                 End If

@@ -2,19 +2,18 @@
    "shell32.dll" finds it as libshell32.so beside the program. It holds only SHGetSpecialFolderPathA,
    for the three folders that PCDInfo asks for, answered with this machine's folders; the
    environment variables LOCALAPPDATA, ProgramData and PUBLIC (its Documents) set them instead. */
-#include <stdint.h>
 #include <stdio.h>
 #include <stdlib.h>
 
 #define MAX_PATH 260
 
 /* Writes "<first set of value, fallback><suffix>" into the caller's MAX_PATH buffer. */
-static int64_t answer(char *path, const char *value, const char *fallback, const char *suffix)
+static int answer(char *path, const char *value, const char *fallback, const char *suffix)
 {
     return snprintf(path, MAX_PATH, "%s%s", value ? value : fallback, suffix) < MAX_PATH;
 }
 
-int64_t SHGetSpecialFolderPathA(void *owner, char *path, int64_t folder, int64_t create)
+int SHGetSpecialFolderPathA(void *owner, char *path, int folder, int create)
 {
     const char *home = getenv("HOME") ? getenv("HOME") : "";
     char fallback[MAX_PATH];

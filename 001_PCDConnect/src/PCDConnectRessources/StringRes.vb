@@ -38,6 +38,7 @@ Public Class StringRes
             Make_ResX("gb")
 
         Catch ex As Exception
+            MessageBox.Show(ex.Message, "StringRes", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
         End Try
 
     End Sub
@@ -69,6 +70,7 @@ Public Class StringRes
         While (en.MoveNext())
             dicEnt = CType(en.Current, DictionaryEntry)
             If (dicEnt.Key.ToString() = key) Then
+                Reader.Close()
                 Return dicEnt.Value.ToString() 'return immediatly if you find the key
             End If
         End While
@@ -106,7 +108,7 @@ Public Class StringRes
                 Writer.AddResource("msgPCDMISIsNotRunning", "PC-DMIS is not running on this machine." & vbCrLf & vbCrLf & "This application is using PC-DMIS automation" & vbCrLf & "and can not execute without having PC-DMIS running." & vbCrLf & vbCrLf & "Start PC-DMIS first and try again.")
                 Writer.AddResource("msgPCDMISIsRunningButHandleNotAccessible", "PC-DMIS is running on this machine," & vbCrLf & vbCrLf & "but its process handle is not accessible." & vbCrLf & "Please start PC-DMIS and this application from the same user.")
                 Writer.AddResource("msgPCDMISNoActivePP", "No active part program found." & vbCrLf & vbCrLf & "This application is using PC-DMIS automation" & vbCrLf & "and expects that a part program is active to write to." & vbCrLf & vbCrLf & "Open a part program and try again")
-                Writer.AddResource("msgOwnerMismatch", "Verschieden Benutzer." & vbCrLf & vbCrLf & "Die Benutzter von PC-DMIS und der Anwendung" & vbCrLf & "die die Automation herstellt sind veschieden." & vbCrLf & vbCrLf & "Bitte starten sie beide Anwendungen vom gleichen Benutzter.")
+                Writer.AddResource("msgOwnerMismatch", "Different users." & vbCrLf & vbCrLf & "The users of PC-DMIS and of the application" & vbCrLf & "that makes the automation are different." & vbCrLf & vbCrLf & "Please start both applications from the same user.")
                 Writer.AddResource("msgPCDMISCannotConnect", "Cannot connect." & vbCrLf & vbCrLf & "Cannot get the connection to PC-DMIS.")
                 Writer.Close()
         End Select

@@ -200,8 +200,10 @@ Public Class PCDInfo
                 Dim locCLSID_LocalServer32 As Microsoft.Win32.RegistryKey = My.Computer.Registry.ClassesRoot.OpenSubKey(sRegistrySubKey)
                 If locCLSID_LocalServer32 IsNot Nothing Then
                     sLocExecutable = locCLSID_LocalServer32.GetValue("").ToString
+                    locCLSID_LocalServer32.Close()
                 End If
                 Trace.WriteLine("GetPCDExecutableFromRegistry - " & sLocExecutable)
+                locRegistrySubKey.Close()
             End If
         Catch LocExeption As Exception
             Me.GenericExeptionMessage(LocExeption, "GetPCDExecutableFromRegistry")
@@ -319,8 +321,8 @@ CharSet:=System.Runtime.InteropServices.CharSet.Ansi, SetLastError:=True)> _
         ByVal hwndowner As IntPtr, _
         <System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.VBByRefStr)> _
           ByRef lpszPath As String, _
-        ByVal nFolder As Long, _
-        ByVal fCreate As Long) As Long
+        ByVal nFolder As Integer, _
+        ByVal fCreate As Integer) As Integer
     End Function
 
     ''' <summary>
@@ -510,8 +512,10 @@ CharSet:=System.Runtime.InteropServices.CharSet.Ansi, SetLastError:=True)> _
                             End If
                         End If
                     Next
+                    SLocRegistryKey.Close()
                 End If
             Next
+            locRegistryKey.Close()
 
         Catch LocExeption As Exception
             Me.GenericExeptionMessage(LocExeption, "GetPCDDisplayNameFromRegistry")
@@ -539,7 +543,7 @@ CharSet:=System.Runtime.InteropServices.CharSet.Ansi, SetLastError:=True)> _
             If PGB IsNot Nothing Then
                 With PGB
                     .Style = ProgressBarStyle.Continuous
-                    .Maximum = sArray.Length - 1
+                    .Maximum = Math.Max(sArray.Length - 1, 0)
                     .Minimum = 0
                     .Visible = True
                     .Step = 1
@@ -575,8 +579,10 @@ CharSet:=System.Runtime.InteropServices.CharSet.Ansi, SetLastError:=True)> _
                             End If
                         End If
                     Next
+                    SLocRegistryKey.Close()
                 End If
             Next
+            locRegistryKey.Close()
         Catch LocEx As Exception
             MessageBox.Show(LocEx.Message, "Public Class PCDInfo - AllInstalledValidPCDVersions", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
         Finally
@@ -601,7 +607,7 @@ CharSet:=System.Runtime.InteropServices.CharSet.Ansi, SetLastError:=True)> _
             If PGB IsNot Nothing Then
                 With PGB
                     ' The bar counts one step per entry, starting at 1.
-                    .Maximum = sValidPCDInstallFolders.Count - 1
+                    .Maximum = Math.Max(sValidPCDInstallFolders.Count - 1, 0)
                     .Minimum = 1
                     .Value = 1
                     .Step = 1
