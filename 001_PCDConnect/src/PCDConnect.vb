@@ -14,7 +14,7 @@ Public Class PCDConnect
 
     'Microsoft ref.
     'http://support.microsoft.com/kb/150777/en-us (I and II)
-    Const ClaNa As String = "WilcoxAssociatesIncPC-DMISWndClass"
+    Const WindowClassName As String = "WilcoxAssociatesIncPC-DMISWndClass"
     ' Use of FindWindow to handle the above.
     Private Declare Auto Function FindWindow Lib "user32" (ByVal lpClassName As String, ByVal lpWindowName As String) As IntPtr
 
@@ -68,7 +68,7 @@ Public Class PCDConnect
                     ' if PC-DMIS is run from a user and this program from another one
                     ' you can not access the handle and so you can not write
                     Dim pHandle As IntPtr = pcdProcess.Handle
-                    System.Diagnostics.Trace.WriteLine("PCDProcess.Handle:" & pcdProcess.Handle.ToString)
+                    System.Diagnostics.Trace.WriteLine("PCDProcess.Handle:" & pHandle.ToString)
                     System.Diagnostics.Trace.Flush()
                     pcdProcess.Dispose()
 
@@ -152,17 +152,17 @@ Public Class PCDConnect
 
         Dim tmp As String = Nothing
         Try
-            Dim oProcessName As New ManagementObjectSearcher("Select * from Win32_Process")
-            Dim ProcessName As ManagementObjectCollection = oProcessName.Get()
+            Dim oProcessSearcher As New ManagementObjectSearcher("Select * from Win32_Process")
+            Dim oProcesses As ManagementObjectCollection = oProcessSearcher.Get()
 
-            For Each pname As ManagementObject In ProcessName
+            For Each oProcess As ManagementObject In oProcesses
                 ' Only the named process counts. WMI's Name is its executable's file name.
-                If Not String.Equals(CStr(pname("Name")), sProcess & ".exe", StringComparison.OrdinalIgnoreCase) Then Continue For
+                If Not String.Equals(CStr(oProcess("Name")), sProcess & ".exe", StringComparison.OrdinalIgnoreCase) Then Continue For
                 ' the process owner is returned as the first & second arguments (User & Domain) of the InvokeMethod()
                 Dim ownerInfo(2) As Object
                 ' GetOwner writes the user into slot 0 and the domain into slot 1. Processes whose
                 ' owner cannot be read leave slot 0 as Nothing and are skipped.
-                pname.InvokeMethod("GetOwner", ownerInfo)
+                oProcess.InvokeMethod("GetOwner", ownerInfo)
 
 
                 If Not (ownerInfo(0) Is Nothing) Then 'exists the user?
