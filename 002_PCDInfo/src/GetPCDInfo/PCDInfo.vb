@@ -387,15 +387,15 @@ CharSet:=System.Runtime.InteropServices.CharSet.Ansi, SetLastError:=True)> _
             ' Collapses the doubled backslash left when PCDRegistrySubkey is empty, so
             ' "...\PC-DMIS\\Option" becomes "...\PC-DMIS\Option".
             sFolder = sFolder.Replace("\\", "\")
-            Dim lSearchOption As String = My.Computer.Registry.GetValue(sFolder, "SearchOrder", Nothing)
+            Dim sSearchOption As String = My.Computer.Registry.GetValue(sFolder, "SearchOrder", Nothing)
             ' Registry.GetValue returns Nothing when the value or its key does not exist; the
             ' fixed default is then used.
-            If lSearchOption Is Nothing Then
-                lSearchOption = "146"
+            If sSearchOption Is Nothing Then
+                sSearchOption = "146"
             End If
             Trace.WriteLine("sReadFrom: " & sFolder)
-            Trace.WriteLine("sSearchOption: " & lSearchOption)
-            Dim sBitString As String = Dec2Bin(lSearchOption)
+            Trace.WriteLine("sSearchOption: " & sSearchOption)
+            Dim sBitString As String = Dec2Bin(sSearchOption)
             Dim locArray() As Char = sBitString.ToCharArray
             Dim OutputArray() As Char = Nothing
             Dim iCount As Integer = 0
@@ -615,9 +615,9 @@ CharSet:=System.Runtime.InteropServices.CharSet.Ansi, SetLastError:=True)> _
                     .Parent.Refresh()
                 End With
             End If
-            For Each sFolder As String In sValidPCDInstallFolders
+            For Each sExecutable As String In sValidPCDInstallFolders
                 If Lbl IsNot Nothing Then
-                    Lbl.Text = "Analyzing " & sFolder
+                    Lbl.Text = "Analyzing " & sExecutable
                 End If
                 If PGB IsNot Nothing Then
                     PGB.PerformStep()
@@ -625,18 +625,18 @@ CharSet:=System.Runtime.InteropServices.CharSet.Ansi, SetLastError:=True)> _
                 End If
                 ' The entries are passed to GetVersionInfo, so they must be executable paths, such
                 ' as the list from AllInstalledValidPCDVersions.
-                Dim LocPCDFileVersion As FileVersionInfo = FileVersionInfo.GetVersionInfo(sFolder)
+                Dim LocPCDFileVersion As FileVersionInfo = FileVersionInfo.GetVersionInfo(sExecutable)
                 If Lbl IsNot Nothing Then
-                    Lbl.Text = "Analyzing " & sFolder & ", " & LocPCDFileVersion.FileMajorPart & ", " & LocPCDFileVersion.FileMinorPart
+                    Lbl.Text = "Analyzing " & sExecutable & ", " & LocPCDFileVersion.FileMajorPart & ", " & LocPCDFileVersion.FileMinorPart
                 End If
                 ' Toolkit support means major version 2011 or later, or 2010 with minor version 3
                 ' or higher. For example, 2010.2 is left out and 2010.3 is added.
                 Select Case LocPCDFileVersion.FileMajorPart
                     Case Is >= 2011
-                        Me._AllInstalledValidPCDVersionsWithTKSupport.Add(sFolder)
+                        Me._AllInstalledValidPCDVersionsWithTKSupport.Add(sExecutable)
                     Case 2010
                         If LocPCDFileVersion.FileMinorPart >= 3 Then
-                            Me._AllInstalledValidPCDVersionsWithTKSupport.Add(sFolder)
+                            Me._AllInstalledValidPCDVersionsWithTKSupport.Add(sExecutable)
                         End If
                 End Select
             Next
